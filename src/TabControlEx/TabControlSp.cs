@@ -49,7 +49,7 @@ namespace TabControlEx
             MyRect mrProtrait = default(MyRect), mrTabs = default(MyRect);
             // A 40-pixel portrait column is split off the left; the rest holds the 18-pixel status
             // band on top and the 19-pixel tab row at the bottom.
-            mrAll.SplitH(40, ref mrProtrait, ref mrTabs);
+            mrAll.SplitH(40, out mrProtrait, out mrTabs);
             MyRect mrProtraitInfoBg = mrTabs.TopRect(18);
             MyRect mrTabsContent = mrTabs.BottomRect(19);
             MyRect mrTabsLeftArrow = mrTabsContent.LeftRect(16);
@@ -58,7 +58,7 @@ namespace TabControlEx
             MyRect mrContactInfoBg = default(MyRect), mrContactStatus = default(MyRect);
             // The first 20 pixels of the status band take the arc image; the remainder takes the
             // stretched arc background and the status text.
-            mrProtraitInfoBg.SplitH(20, ref mrContactInfoBg, ref mrContactStatus);
+            mrProtraitInfoBg.SplitH(20, out mrContactInfoBg, out mrContactStatus);
 
             // The background goes first because every later call paints over it.
             mg.DrawImageStretch(m_bmpbg, mrAll, false);

@@ -45,7 +45,7 @@ namespace TabControlEx
             // split into two equal tab slots.
             MyRect mrContentAll = mrAll.ShrinkH(20);
             MyRect mrContentLeft = default(MyRect), mrContentRight = default(MyRect);
-            mrContentAll.SplitH(ref mrContentLeft, ref mrContentRight);
+            mrContentAll.SplitH(out mrContentLeft, out mrContentRight);
             mg.DrawImageAlign(m_bmpleftarrow, mrLeftSide, AlignH.Center, AlignV.Center, true);
             mg.DrawImageAlign(m_bmprightarrow, mrRightSide, AlignH.Center, AlignV.Center, true);
             MyRect mrhighlight;
