@@ -13,6 +13,7 @@ namespace CaltaFen.Library.UIClient
         /// </summary>
         int _isHover;
         bool _timerStart;
+        TabControlEventArgs _selectedArgs;
 
         public EventHandler GotForcus;
 
@@ -181,10 +182,9 @@ namespace CaltaFen.Library.UIClient
         {
             if (_interlChange)
                 return;
-            if (_tabPages.RefreshAfterSelected(e))
-            {
-                FixLocation();
-            }
+            // Mono's SelectedIndex setter still reads its pages after raising Selected, so the
+            // relayout waits for SelectedIndexChanged, which it raises last.
+            _selectedArgs = e;
             if (Selected != null)
             {
                 // Reports the real selected position, not the inner tab control's view position.
@@ -210,6 +210,22 @@ namespace CaltaFen.Library.UIClient
         {
             if (_interlChange)
                 return;
+            if (_selectedArgs != null)
+            {
+                _interlChange = true;
+                try
+                {
+                    if (_tabPages.RefreshAfterSelected(_selectedArgs))
+                    {
+                        FixLocation();
+                    }
+                }
+                finally
+                {
+                    _selectedArgs = null;
+                    _interlChange = false;
+                }
+            }
             if (SelectedIndexChanged != null)
             {
                 SelectedIndexChanged(sender, e);

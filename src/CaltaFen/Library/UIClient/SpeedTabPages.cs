@@ -193,17 +193,12 @@ namespace CaltaFen.Library.UIClient
                 // Only the tail is laid out here, starting from the current leftmost tab. The page
                 // is appended at the end, so earlier indices do not move.
                 RefreshPageAfterAdd(tabPage);
+                // Laid out now, so nothing is left to replay against later removals.
+                _pageChangeActionList.Clear();
             }
         }
         public void RemoveAt(int pageIdx)
         {
-            // A page that is not on screen is removed without a relayout. The view table still
-            // holds page indices recorded before the removal.
-            if (!_pageIdxListVDic.ContainsKey(pageIdx))
-            {
-                _pageList.RemoveAt(pageIdx);
-                return;
-            }
             _pageList.RemoveAt(pageIdx);
             // Queued so RefreshPageAfterChange can shift the saved selected and leftmost page
             // indices past this removal.
@@ -350,125 +345,136 @@ namespace CaltaFen.Library.UIClient
             {
                 return;
             }
-            if (stepCount == 1)
+            // Mono raises selection events when a page before the selected one is inserted or
+            // removed; the parent forwards none of them for a move that keeps the selection.
+            bool quiet = _parent._interlChange;
+            _parent._interlChange = true;
+            try
             {
-                // Nothing is hidden on the right, so there is nowhere to scroll.
-                if (_hideCountR == 0)
+                if (stepCount == 1)
                 {
-                    return;
-                }
-                // The first visible position moves one step right before any tabs are re-added;
-                // the loop below fills from that position.
-                _firstIdxV += 1;
-                int rightSideWidth = 0;
-                int selectedIdx = _pageIdxListV[_owner.SelectedIndex];
-                // When the new first position runs past the table, filling starts at the page
-                // after the last mapped one.
-                int rightPageIdx = _pageIdxListV.Count > _firstIdxV ? _pageIdxListV[_firstIdxV] : _pageIdxListV[_pageIdxListV.Count - 1] + 1;
-                int tabIdx = _firstIdxV;
-                while (rightPageIdx < _pageList.Count)
-                {
-                    if (!_pageIdxListVDic.ContainsKey(rightPageIdx))
+                    // Nothing is hidden on the right, so there is nowhere to scroll.
+                    if (_hideCountR == 0)
                     {
-                        // A missing page that sorts before the selected tab goes just before the
-                        // last slot. This keeps the selected tab at the end while it is out of
-                        // order.
-                        if (rightPageIdx < selectedIdx)
-                        {
-                            _owner.TabPages.Insert(_owner.TabPages.Count - 1, _pageList[rightPageIdx]);
-                            _pageIdxListV.Insert(_pageIdxListV.Count - 1, rightPageIdx);
-                            _pageIdxListVDic.Add(rightPageIdx, rightPageIdx);
-                        }
-                        else
-                        {
-                            _owner.TabPages.Add(_pageList[rightPageIdx]);
-                            _pageIdxListV.Add(rightPageIdx);
-                            _pageIdxListVDic.Add(rightPageIdx, rightPageIdx);
-                        }
+                        return;
                     }
-                    // Widths are summed from the new first position. The first tab that pushes the
-                    // sum past TabWidth is still added, giving a partly hidden tab at the right
-                    // edge.
-                    rightSideWidth += _owner.GetTabRect(tabIdx).Width;
-                    if (rightSideWidth > TabWidth)
+                    // The first visible position moves one step right before any tabs are re-added;
+                    // the loop below fills from that position.
+                    _firstIdxV += 1;
+                    int rightSideWidth = 0;
+                    int selectedIdx = _pageIdxListV[_owner.SelectedIndex];
+                    // When the new first position runs past the table, filling starts at the page
+                    // after the last mapped one.
+                    int rightPageIdx = _pageIdxListV.Count > _firstIdxV ? _pageIdxListV[_firstIdxV] : _pageIdxListV[_pageIdxListV.Count - 1] + 1;
+                    int tabIdx = _firstIdxV;
+                    while (rightPageIdx < _pageList.Count)
                     {
-                        break;
+                        if (!_pageIdxListVDic.ContainsKey(rightPageIdx))
+                        {
+                            // A missing page that sorts before the selected tab goes just before the
+                            // last slot. This keeps the selected tab at the end while it is out of
+                            // order.
+                            if (rightPageIdx < selectedIdx)
+                            {
+                                _owner.TabPages.Insert(_owner.TabPages.Count - 1, _pageList[rightPageIdx]);
+                                _pageIdxListV.Insert(_pageIdxListV.Count - 1, rightPageIdx);
+                                _pageIdxListVDic.Add(rightPageIdx, rightPageIdx);
+                            }
+                            else
+                            {
+                                _owner.TabPages.Add(_pageList[rightPageIdx]);
+                                _pageIdxListV.Add(rightPageIdx);
+                                _pageIdxListVDic.Add(rightPageIdx, rightPageIdx);
+                            }
+                        }
+                        // Widths are summed from the new first position. The first tab that pushes the
+                        // sum past TabWidth is still added, giving a partly hidden tab at the right
+                        // edge.
+                        rightSideWidth += _owner.GetTabRect(tabIdx).Width;
+                        if (rightSideWidth > TabWidth)
+                        {
+                            break;
+                        }
+                        rightPageIdx += 1;
+                        tabIdx += 1;
                     }
-                    rightPageIdx += 1;
-                    tabIdx += 1;
+                    // The selected tab is at or right of the first position, so the oldest left tab is
+                    // dropped. _firstIdxV shifts back to point at the same tab.
+                    if (_owner.SelectedIndex >= _firstIdxV)
+                    {
+                        _owner.TabPages.RemoveAt(0);
+                        _pageIdxListVDic.Remove(_pageIdxListV[0]);
+                        _pageIdxListV.RemoveAt(0);
+                        _firstIdxV -= 1;
+                    }
+                    else if ((_firstIdxV - _owner.SelectedIndex) > 1)
+                    {
+                        _owner.TabPages.RemoveAt(1);
+                        _pageIdxListVDic.Remove(_pageIdxListV[1]);
+                        _pageIdxListV.RemoveAt(1);
+                        _firstIdxV -= 1;
+                    }
                 }
-                // The selected tab is at or right of the first position, so the oldest left tab is
-                // dropped. _firstIdxV shifts back to point at the same tab.
-                if (_owner.SelectedIndex >= _firstIdxV)
+                else if (stepCount == -1)
                 {
-                    _owner.TabPages.RemoveAt(0);
-                    _pageIdxListVDic.Remove(_pageIdxListV[0]);
-                    _pageIdxListV.RemoveAt(0);
-                    _firstIdxV -= 1;
-                }
-                else if ((_firstIdxV - _owner.SelectedIndex) > 1)
-                {
-                    _owner.TabPages.RemoveAt(1);
-                    _pageIdxListVDic.Remove(_pageIdxListV[1]);
-                    _pageIdxListV.RemoveAt(1);
-                    _firstIdxV -= 1;
-                }
-            }
-            else if (stepCount == -1)
-            {
-                // The leftmost visible page is page 0, so there is nothing further left.
-                if (_pageIdxListV[_firstIdxV] == 0)
-                {
-                    return;
-                }
-                int selectedIdx = _pageIdxListV[_owner.SelectedIndex];
-                int leftPageIdx = _pageIdxListV[_firstIdxV] - 1;
-                // If the page to reveal is the pinned selected tab already held on the left, the
-                // first position just moves onto it and nothing is inserted.
-                if (leftPageIdx != selectedIdx)
-                {
-                    _owner.TabPages.Insert(_firstIdxV, _pageList[leftPageIdx]);
-                    _pageIdxListV.Insert(_firstIdxV, leftPageIdx);
-                    _pageIdxListVDic.Add(leftPageIdx, leftPageIdx);
-                }
-                else
-                {
-                    _firstIdxV--;
-                }
+                    // The leftmost visible page is page 0, so there is nothing further left.
+                    if (_pageIdxListV[_firstIdxV] == 0)
+                    {
+                        return;
+                    }
+                    int selectedIdx = _pageIdxListV[_owner.SelectedIndex];
+                    int leftPageIdx = _pageIdxListV[_firstIdxV] - 1;
+                    // If the page to reveal is the pinned selected tab already held on the left, the
+                    // first position just moves onto it and nothing is inserted.
+                    if (leftPageIdx != selectedIdx)
+                    {
+                        _owner.TabPages.Insert(_firstIdxV, _pageList[leftPageIdx]);
+                        _pageIdxListV.Insert(_firstIdxV, leftPageIdx);
+                        _pageIdxListVDic.Add(leftPageIdx, leftPageIdx);
+                    }
+                    else
+                    {
+                        _firstIdxV--;
+                    }
 
-                int leftWidth = 0;
-                int i = _firstIdxV;
-                leftPageIdx = _pageIdxListV[_firstIdxV];
-                // Finds the first position past the width limit. The overflowing tab is kept as
-                // the partly hidden one.
-                while (leftPageIdx < _pageList.Count)
-                {
-                    leftWidth += _owner.GetTabRect(i).Width;
-                    if (leftWidth > TabWidth)
+                    int leftWidth = 0;
+                    int i = _firstIdxV;
+                    leftPageIdx = _pageIdxListV[_firstIdxV];
+                    // Finds the first position past the width limit. The overflowing tab is kept as
+                    // the partly hidden one.
+                    while (leftPageIdx < _pageList.Count)
                     {
+                        leftWidth += _owner.GetTabRect(i).Width;
+                        if (leftWidth > TabWidth)
+                        {
+                            i += 1;
+                            break;
+                        }
+                        leftPageIdx += 1;
                         i += 1;
-                        break;
                     }
-                    leftPageIdx += 1;
-                    i += 1;
-                }
-                // Trims every tab right of that point except the selected one, which always stays
-                // in the view.
-                while (i < _pageIdxListV.Count)
-                {
-                    if (_pageIdxListV[i] != selectedIdx)
+                    // Trims every tab right of that point except the selected one, which always stays
+                    // in the view.
+                    while (i < _pageIdxListV.Count)
                     {
-                        _owner.TabPages.RemoveAt(i);
-                        _pageIdxListVDic.Remove(_pageIdxListV[i]);
-                        _pageIdxListV.RemoveAt(i);
-                        i -= 1;
+                        if (_pageIdxListV[i] != selectedIdx)
+                        {
+                            _owner.TabPages.RemoveAt(i);
+                            _pageIdxListVDic.Remove(_pageIdxListV[i]);
+                            _pageIdxListV.RemoveAt(i);
+                            i -= 1;
+                        }
+                        i += 1;
                     }
-                    i += 1;
                 }
+                // The hidden count depends on the widths after the move, so it is computed again once
+                // every insert and removal is done.
+                FixHideCount();
             }
-            // The hidden count depends on the widths after the move, so it is computed again once
-            // every insert and removal is done.
-            FixHideCount();
+            finally
+            {
+                _parent._interlChange = quiet;
+            }
         }
         /// <summary>
         /// 判断某个索引对应的页签是否可见
@@ -662,6 +668,8 @@ namespace CaltaFen.Library.UIClient
                     return;
                 }
             }
+            bool quiet = _parent._interlChange;
+            _parent._interlChange = true;
             try
             {
                 int totalWidth = 0;
@@ -710,6 +718,7 @@ namespace CaltaFen.Library.UIClient
             }
             finally
             {
+                _parent._interlChange = quiet;
                 FixHideCount();
                 // Runs even when trimming fails, so the hidden count and the control positions
                 // still match the current tabs.
@@ -820,6 +829,13 @@ namespace CaltaFen.Library.UIClient
                 int totalWidth = 0;
                 int nextPageIdx = curTabLeftPageIdx;
                 int tabIdx = 0;
+                if (curTabLeftPageIdx > curSelectedIdx)
+                {
+                    // Position 0 holds the selected page, pinned left of the leftmost one.
+                    _owner.TabPages.Add(_pageList[curSelectedIdx]);
+                    this._pageIdxListV.Add(curSelectedIdx);
+                    this._pageIdxListVDic.Add(curSelectedIdx, curSelectedIdx);
+                }
                 while (nextPageIdx < _pageList.Count)
                 {
                     if (!this._pageIdxListVDic.ContainsKey(nextPageIdx))
@@ -830,7 +846,7 @@ namespace CaltaFen.Library.UIClient
                     }
                     // While the selected page lies left of the leftmost page, widths are not
                     // counted. The loop then adds every page to the right.
-                    if (curTabLeftPageIdx < curSelectedIdx)
+                    if (curTabLeftPageIdx <= curSelectedIdx)
                     {
                         //不计算返回右侧的长度
                         totalWidth += _owner.GetTabRect(tabIdx).Width;
@@ -869,9 +885,11 @@ namespace CaltaFen.Library.UIClient
                 this._pageChanged = false;
                 _pageChangeActionList.Clear();
                 _parent._interlChange = false;
-                // Reselects only when the selected page was removed or nothing was selected. The
-                // wrap with _interlChange keeps this selection from raising the parent's handler.
-                if (selectedChange)
+                // Reselects when the selected page was removed, nothing was selected, or the
+                // relayout left the selection elsewhere (Mono selects the first page added after
+                // Clear). The wrap with _interlChange keeps this selection from raising the
+                // parent's handler.
+                if (selectedChange || _owner.SelectedIndex != this._pageIdxListV.IndexOf(curSelectedIdx))
                 {
                     _parent._interlChange = true;
                     try
