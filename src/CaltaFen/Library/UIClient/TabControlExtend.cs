@@ -204,15 +204,17 @@ namespace CaltaFen.Library.UIClient
             // tabPages.
             this.IsSinglePanel = false;
             var p = new TabPage(title);
-            this.tabControl1.TabPages.Add(p);
+            // The content goes first: Mono raises SelectedIndexChanged while the first tab is
+            // added, and the handler reads the content at the tab's index.
             this.tabPages.Add(item);
+            this.tabControl1.TabPages.Add(p);
         }
 
         public void AddTabPage(Control item, TabPage tp)
         {
             this.IsSinglePanel = false;
-            this.tabControl1.TabPages.Add(tp);
             this.tabPages.Add(item);
+            this.tabControl1.TabPages.Add(tp);
         }
 
         public void AddTabPage(TabPage tp) //单个卡片
@@ -246,7 +248,12 @@ namespace CaltaFen.Library.UIClient
                     this.tabPages.RemoveAt(index);
                 // The content entry is removed before the tab. If the selection moves during
                 // removal, the index already points into the shortened list.
+                int selected = this.tabControl1.SelectedIndex;
                 this.tabControl1.TabPages.RemoveAt(index);
+                // Mono raises nothing when the selected tab is removed and the next one takes its
+                // index, so the content is swapped here.
+                if (index == selected && this.tabControl1.SelectedIndex == selected)
+                    this.tabControl1_SelectedIndexChanged(this.tabControl1, EventArgs.Empty);
             }
         }
 
