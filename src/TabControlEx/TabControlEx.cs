@@ -300,7 +300,7 @@ namespace TabControlEx
                                 item1.Image = new Bitmap(path);
                                 item1.ImagePath = path;
                                 item1.Type = false;
-                                item1.Text = path.Substring(path.LastIndexOf("\\") + 1);
+                                item1.Text = System.IO.Path.GetFileName(path);
                                 this.ImageCustom.Add(item1);
                             }
                         }
@@ -570,6 +570,7 @@ namespace TabControlEx
             this.tbKeyDeal.Location = new Point(-100, -100);
             this.tbKeyDeal.Size = new Size(10, 10);
             this.tbKeyDeal.Parent = this;
+            this.tbKeyDeal.KeyDown += new KeyEventHandler(TabControl_KeyDown);
             SelectedIndex = 0;
             NewMessageList = new ArrayList();
         }

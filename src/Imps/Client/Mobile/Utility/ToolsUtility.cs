@@ -13,7 +13,8 @@ namespace Imps.Client.Mobile.Utility
 
         private static float GetScreenDpi()
         {
-            using (Graphics g = Graphics.FromHwnd(IntPtr.Zero))
+            using (System.Windows.Forms.Control probe = new System.Windows.Forms.Control())
+            using (Graphics g = probe.CreateGraphics())
                 return g.DpiX;
         }
 
