@@ -26,6 +26,7 @@ namespace Example
             form.Controls.Add(extend);
             foreach (string title in new[] { "Inbox", "Sent", "Drafts" })
                 extend.AddTabPage(new Label { Text = title + " content", Dock = DockStyle.Fill }, title);
+            extend.SetSelectedIndex(0);
 
             TabControlSp sp = new TabControlSp();
             Phone(form, 10, sp);
@@ -34,8 +35,8 @@ namespace Example
 
             TabControlEx.TabControl tabs = new TabControlEx.TabControl();
             Phone(form, 260, tabs);
-            AddPages(tabs, TabPageType.ContactPage, TabPageType.MessageHistory, TabPageType.PhoneHistory);
-            tabs.TabPages[0].TipText = "Contacts";
+            AddPages(tabs, TabPageType.ContactPage, TabPageType.PGGroup, TabPageType.NewsInfo);
+            tabs.SetSelectTabPage(tabs.TabPages[0]);
 
             TabControlSpInfo info = new TabControlSpInfo();
             Phone(form, 510, info);
