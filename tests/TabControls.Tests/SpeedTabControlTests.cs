@@ -93,6 +93,26 @@ namespace TabControls.Tests
         }
 
         [Fact]
+        public void PagesAddedToAnEmptyStripShowAtOnce()
+        {
+            SpeedTabControl one = new SpeedTabControl { Width = 500 };
+            SpeedTabControl many = new SpeedTabControl { Width = 500 };
+            using (new Shown(one, many))
+            {
+                one.TabPages.Add("A");
+                one.SelectedIndex = 0;
+                Assert.Equal("A", one.SelectedTab.Text);
+                many.TabPages.AddRange(Enumerable.Range(0, 20).Select(i => new TabPage("P" + i)).ToArray());
+                TabControl inner = (TabControl)typeof(SpeedTabControl).GetField("tabControl1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(many);
+                Assert.Equal(9, inner.TabCount);
+                many.TabPages.BeginUpdate();
+                many.TabPages[1].Text = "a much longer caption than the others";
+                many.TabPages.EndUpdate();
+                Assert.True(inner.TabCount < 9);
+            }
+        }
+
+        [Fact]
         public void NextAndPreviousScrollOnePageKeepingTheSelectionPinned()
         {
             Click("tsbNext");
@@ -159,7 +179,20 @@ namespace TabControls.Tests
             events.Clear();
             Key(Keys.Right);
             AssertSelected(1);
-            Assert.Equal(new[] { "Selecting 1", "Selected 1", "SelectedIndexChanged 1" }, events.Distinct());
+            Assert.Equal(new[] { "Selecting 1", "Selected 1", "SelectedIndexChanged 1" }, events);
+        }
+
+        [Fact]
+        public void ACancelledSelectingKeepsTheSelection()
+        {
+            speed.Selecting += (sender, e) => e.Cancel = true;
+            System.Drawing.Rectangle r = Inner.GetTabRect(3);
+            Raise(Inner, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
+            shown.Pump();
+            AssertSelected(0);
+            Key(Keys.Right);
+            AssertSelected(0);
+            Assert.Equal(new[] { "Selecting 3", "Selecting 1" }, events);
         }
 
         [Fact]
@@ -171,6 +204,22 @@ namespace TabControls.Tests
             Key(Keys.Left);
             AssertSelected(int.Parse(left.Substring(1)) - 1);
             Assert.StartsWith(speed.SelectedTab.Text + "*", View);
+        }
+
+        [Fact]
+        public void SelectingLeftOfTheLastViewHighlightsThatPage()
+        {
+            Click("tsbLast");
+            events.Clear();
+            TabPage reported = null;
+            speed.Selected += (sender, e) => reported = e.TabPage;
+            speed.SelectedIndex = 13;
+            AssertSelected(13);
+            Assert.Same(speed.SelectedTab, reported);
+            Assert.Equal(new[] { "Selecting 13", "Selected 13", "SelectedIndexChanged 13" }, events);
+            Key(Keys.Left);
+            AssertSelected(12);
+            Assert.Same(speed.SelectedTab, reported);
         }
 
         [Fact]
@@ -249,6 +298,9 @@ namespace TabControls.Tests
             speed.Width = 700;
             shown.Pump();
             Assert.True(Inner.TabCount > 9);
+            speed.Width = 500;
+            shown.Pump();
+            Assert.Equal(9, Inner.TabCount);
         }
     }
 }

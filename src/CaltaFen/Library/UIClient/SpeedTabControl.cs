@@ -151,16 +151,13 @@ namespace CaltaFen.Library.UIClient
 
         void TabControlRo_SizeChanged(object sender, EventArgs e)
         {
-            if (Tag == null)
-            {
-                // Tag holds the last tab area width, e.g. 690 - 119 = 571. A resize that leaves
-                // this width unchanged refreshes nothing.
-                Tag = Width - toolStrip1.Width;
-            }
-            else if (Convert.ToInt32(Tag) == (Width - toolStrip1.Width))
+            // Tag holds the last tab area width, e.g. 690 - 119 = 571. A resize that leaves
+            // this width unchanged refreshes nothing.
+            if (Tag != null && Convert.ToInt32(Tag) == (Width - toolStrip1.Width))
             {
                 return; //尺寸没有过量变化 防止某时的误操作
             }
+            Tag = Width - toolStrip1.Width;
             _tabPages.TabWidth = Width - toolStrip1.Width;
             _tabPages.RefreshText(null);
         }
@@ -200,9 +197,10 @@ namespace CaltaFen.Library.UIClient
             {
                 // Converts the position among shown tabs into the real page position before
                 // passing it on.
-                Selecting(sender,
-                          new TabControlCancelEventArgs(e.TabPage, _tabPages.ViewIdx2Idx(e.TabPageIndex), false,
-                                                        TabControlAction.Selecting));
+                var args = new TabControlCancelEventArgs(e.TabPage, _tabPages.ViewIdx2Idx(e.TabPageIndex), false,
+                                                         TabControlAction.Selecting);
+                Selecting(sender, args);
+                e.Cancel = args.Cancel;
             }
         }
 

@@ -176,14 +176,6 @@ namespace CaltaFen.Library.UIClient
             // The handler only sets a flag. Captions are re-measured in EndUpdate, not at the
             // moment the text changes.
             tabPage.TextChanged += new EventHandler(tabPage_TextChanged);
-            // With no pages yet, or with nothing shown while pages are marked hidden on the right,
-            // the page is only stored. Layout then waits for the next refresh or rebuild.
-            if (_pageList.Count == 0 || (_pageIdxListV.Count == 0 && _hideCountR != 0))
-            {
-                _pageList.Add(tabPage);
-                return;
-            }
-
             _pageList.Add(tabPage);
             // PageIdx is recorded as the new Count, one past the index the page actually landed
             // at. UpdatePageIdx shifts indices at or after this value.
@@ -216,13 +208,6 @@ namespace CaltaFen.Library.UIClient
         public void AddRange(TabPage[] pages)
         {
             this._pageChanged = true;
-            // The early-return path adds the pages without hooking TextChanged, unlike the loop
-            // below.
-            if (_pageList.Count == 0 || (_pageIdxListV.Count == 0 && _hideCountR != 0))
-            {
-                this._pageList.AddRange(pages);
-                return;
-            }
             foreach (TabPage tabPage in pages)
             {
                 this._pageList.Add(tabPage);
@@ -507,6 +492,7 @@ namespace CaltaFen.Library.UIClient
             _pageIdxListVDic.Clear();
             // The flag tells the parent control to ignore the selection events raised while the
             // tab set is rebuilt.
+            bool quiet = _parent._interlChange;
             _parent._interlChange = true;
             _owner.TabPages.Clear();
             List<int> tabWidthList = new List<int>();
@@ -541,9 +527,7 @@ namespace CaltaFen.Library.UIClient
                         _owner.TabPages.Insert(0, _pageList[nextPageIdx]);
                         int pageWith = _owner.GetTabRect(0).Width;
                         totalWidth += pageWith;
-                        // Added at the end of the table, not the front, so the table order no
-                        // longer matches the tab order at this point.
-                        _pageIdxListV.Add(nextPageIdx);
+                        _pageIdxListV.Insert(0, nextPageIdx);
                         _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
                         if (totalWidth > TabWidth)
                         {
@@ -553,7 +537,7 @@ namespace CaltaFen.Library.UIClient
                                 totalWidth -= tabWidthList[i];
                                 if (totalWidth <= TabWidth)
                                 {
-                                    if (_pageIdxListV[i] == selPageIndex)
+                                    if (_pageIdxListV[_pageIdxListV.Count - 1] == selPageIndex)
                                     {
                                         // A gap wider than 60 pixels is left as it is rather than
                                         // giving up the newly added left tab.
@@ -638,9 +622,9 @@ namespace CaltaFen.Library.UIClient
             finally
             {
                 // Clearing first makes the next assignment a real change, so the selection event
-                // fires after _interlChange is reset.
+                // fires once _interlChange is back to what the caller had.
                 this._owner.SelectedIndex = -1;
-                this._parent._interlChange = false;
+                this._parent._interlChange = quiet;
                 // If the target was trimmed away, IndexOf returns -1 and no tab is selected.
                 this._owner.SelectedIndex = this._pageIdxListV.IndexOf(selPageIndex);
                 this.FixHideCount();
@@ -910,7 +894,7 @@ namespace CaltaFen.Library.UIClient
         {
             try
             {
-                // Mirrors the guard in Add and AddRange, where pages were only stored.
+                // Nothing to lay out without pages.
                 if (_pageList.Count == 0 || (_pageIdxListV.Count == 0 && _hideCountR != 0))
                 {
                     return;
