@@ -26,7 +26,6 @@ namespace Example
             form.Controls.Add(extend);
             foreach (string title in new[] { "Inbox", "Sent", "Drafts" })
                 extend.AddTabPage(new Label { Text = title + " content", Dock = DockStyle.Fill }, title);
-            extend.SetSelectedIndex(0);
 
             TabControlSp sp = new TabControlSp();
             Phone(form, 10, sp);

@@ -53,6 +53,18 @@ namespace TabControls.Tests
         }
 
         [Fact]
+        public void ContentAddedBeforeTheFormIsShownShowsTheFirstTab()
+        {
+            TabControlExtend early = new TabControlExtend();
+            Label first = new Label();
+            early.AddTabPage(first, "a");
+            early.AddTabPage(new Label(), "b");
+            early.AddTabPage(new Label(), new TabPage("c"));
+            using (new Shown(early))
+                Assert.Same(first, Assert.Single(early.ContentPanel.Controls.Cast()));
+        }
+
+        [Fact]
         public void SinglePanelTabsTellTheHostWithTheirTag()
         {
             extend.AddTabPage("a", "tag a");

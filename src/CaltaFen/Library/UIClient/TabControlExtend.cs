@@ -208,6 +208,9 @@ namespace CaltaFen.Library.UIClient
             // added, and the handler reads the content at the tab's index.
             this.tabPages.Add(item);
             this.tabControl1.TabPages.Add(p);
+            // Mono raises no SelectedIndexChanged for a first tab added before the handle exists.
+            if (this.tabControl1.SelectedTab == p)
+                this.tabControl1_SelectedIndexChanged(this.tabControl1, EventArgs.Empty);
         }
 
         public void AddTabPage(Control item, TabPage tp)
@@ -215,6 +218,8 @@ namespace CaltaFen.Library.UIClient
             this.IsSinglePanel = false;
             this.tabPages.Add(item);
             this.tabControl1.TabPages.Add(tp);
+            if (this.tabControl1.SelectedTab == tp)
+                this.tabControl1_SelectedIndexChanged(this.tabControl1, EventArgs.Empty);
         }
 
         public void AddTabPage(TabPage tp) //单个卡片
