@@ -46,7 +46,7 @@ namespace Example
             Phone(form, 760, chat);
             chat.AddNewMessage("Hello");
 
-            PortraitSelectNew portraits = new PortraitSelectNew { DeleteButton = new Button() };
+            PortraitSelectNew portraits = new PortraitSelectNew { DeleteButton = new Button(), Dock = DockStyle.Fill };
             Phone(form, 1010, portraits);
             portraits.DoAddPortrait(null, EventArgs.Empty);
 

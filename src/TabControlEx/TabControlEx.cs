@@ -157,6 +157,8 @@ namespace TabControlEx
                 // pending, so any value assigned through NewMessageImage is replaced here.
                 newMessageImage = ToolsUtility.GetResourceImage("T_NewMessage");
                 if (newMessageImage != null) mg.DrawImage(newMessageImage, topLeft222, true);
+                // Saved for tap testing in OnMouseDown, as TabControl saves its page's rectangle.
+                NewMessageRect = topLeft222;
             }
         }
 
@@ -167,8 +169,7 @@ namespace TabControlEx
         protected override void OnMouseDown(MouseEventArgs e)
         {
             this.Focus();
-            // NewMessageRect is never set in this class, so this test only passes if the rectangle
-            // is given elsewhere. The click reports the most recently added message.
+            // The click reports the most recently added message.
             if (NewMessageList.Count > 0)
                 if (NewMessageRect.Contains(e.X, e.Y))
                     if (NewMessageClick != null)
@@ -329,7 +330,31 @@ namespace TabControlEx
         {
         }
 
-
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            // Rows ItemHeight high from iStartY, the built-in list first and then the user's own,
+            // drawn off screen and copied in one call.
+            iSystemStartY = iStartY;
+            iCustomStartY = iSystemStartY + ImageSystem.Count * ItemHeight;
+            iAllHeight = Count * ItemHeight;
+            Bitmap bitmap = new Bitmap(this.ClientRectangle.Width, this.ClientRectangle.Height);
+            Graphics g = Graphics.FromImage(bitmap);
+            g.Clear(BackColor);
+            for (int i = 0; i < Count; i++)
+            {
+                bool bSystem;
+                ImageItem item = GetSelectedItem(i, out bSystem);
+                item.Bounds = new Rectangle(0, iSystemStartY + i * ItemHeight, this.ClientRectangle.Width, ItemHeight);
+                if (i == SelectedIndex)
+                    g.FillRectangle(SystemBrushes.Highlight, item.Bounds);
+                g.DrawImage(item.Image, item.Bounds.X + 2, item.Bounds.Y + 2, ItemHeight - 4, ItemHeight - 4);
+                g.DrawString(item.Text, font, i == SelectedIndex ? SystemBrushes.HighlightText : SystemBrushes.ControlText,
+                             item.Bounds.X + ItemHeight, item.Bounds.Y + (ItemHeight - font.Height) / 2);
+            }
+            e.Graphics.DrawImage(bitmap, e.ClipRectangle, e.ClipRectangle, GraphicsUnit.Pixel);
+            g.Dispose();
+            bitmap.Dispose();
+        }
 
         private int Count
         {
@@ -372,7 +397,7 @@ namespace TabControlEx
             }
             // The scrollbar only moves when the row lies wholly outside the view; a row that is
             // partly visible leaves the scroll position unchanged.
-            if (i2 < j1 || i1 >= j2)
+            if (i2 <= j1 || i1 >= j2)
             {
                 vscroll.Value = SelectedIndex;
             }
@@ -412,9 +437,8 @@ namespace TabControlEx
         {
 
 
-            // Hit testing relies on each item's Bounds, which stays empty until something sets it,
-            // so taps do nothing until then. The built-in list is checked first and the first
-            // match wins.
+            // Hit testing relies on each item's Bounds, set to its row by OnPaint. The built-in
+            // list is checked first and the first match wins.
             foreach (ImageItem item in this.ImageSystem)
             {
                 if (item.Bounds.Contains(e.X, e.Y))
@@ -477,7 +501,7 @@ namespace TabControlEx
         public bool AddingNewTabPage = true;
         public KeyControl tbKeyDeal;
 
-        protected int HeightSelf { get { return iTabPageHeight1 + iTabPageHeight2; } }
+        protected internal int HeightSelf { get { return iTabPageHeight1 + iTabPageHeight2; } }
 
         public ArrayList NewMessageList;
 

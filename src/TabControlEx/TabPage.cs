@@ -99,13 +99,15 @@ namespace TabControlEx
 
 
         /// <summary>
-        /// History-type pages sit under the shorter history header; all other types use the main
-        /// header height.
+        /// A page in a TabControl sits right under that control's header. Outside one,
+        /// history-type pages take the shorter history header; all other types the main header.
         /// </summary>
         public int HeightTabControl
         { 
             get
             {
+                if (Parent is TabControl)
+                    return ((TabControl)Parent).HeightSelf;
                 if(this.TabPageType == TabPageType.MessageHistory || this.TabPageType == TabPageType.PhoneHistory )
                     return ToolsUtility.TabControlHeight_History;
                 else
@@ -119,6 +121,9 @@ namespace TabControlEx
         /// </summary>
         protected override void OnPaint(PaintEventArgs e)
         {
+            // A page removed before its queued paint arrives has no parent and paints nothing.
+            if (Parent == null)
+                return;
             // Every paint re-applies position and size from the parent, so a page always fills the
             // area below its header, whatever bounds were set from outside.
             BackColor = Parent.BackColor;

@@ -146,7 +146,7 @@ namespace TabControls.Tests
                 tabs.Invalidated += (sender, e) => repaints++;
                 tabs.TabPages[0].TipText = "tip";
                 Assert.Equal(1, repaints);
-                Assert.Equal(new Rectangle(0, 37, 240, 320 - 37), tabs.TabPages[0].Bounds);
+                Assert.Equal(new Rectangle(0, 60, 240, 320 - 60), tabs.TabPages[0].Bounds);
             }
         }
 
@@ -169,6 +169,7 @@ namespace TabControls.Tests
                 Assert.True(HasText(Render(sp), band));
                 sp.NewMessageList.Add("new");
                 shown.Pump();
+                Assert.Equal(37, sp.TabPages[0].Top);
             }
         }
 
@@ -182,6 +183,8 @@ namespace TabControls.Tests
                 info.TabPages[1].TipText = "";
                 info.SelectedIndex = 1;
                 Assert.False(HasText(Render(info), new Rectangle(120, 0, 100, 19)));
+                shown.Pump();
+                Assert.Equal(19, info.TabPages[0].Top);
             }
         }
 
@@ -198,6 +201,60 @@ namespace TabControls.Tests
                 Label content = new Label();
                 chat.AddControl(content);
                 Assert.Equal(new Rectangle(2, 42, 240, 320 - 42), content.Bounds);
+            }
+        }
+
+        [Fact]
+        public void ATapOnChatTabControlsMessageIconRaisesNewMessageClick()
+        {
+            ChatTabControl chat = new ChatTabControl();
+            List<object> clicked = new List<object>();
+            chat.NewMessageClick += (sender, e) => clicked.Add(sender);
+            using (Shown shown = new Shown(chat))
+            {
+                chat.AddNewMessage("first");
+                chat.AddNewMessage("newest");
+                shown.Pump();
+                Tap(chat, new Rectangle(240 - 16, 19, 16, 19));
+                Assert.Equal(new object[] { "newest" }, clicked);
+            }
+        }
+
+        [Fact]
+        public void PortraitRowsShowTheirCaptionsAndATapSelectsOne()
+        {
+            string own = ToolsUtility.CustPortrait;
+            new Bitmap(4, 4).Save(own + "mine.png", ImageFormat.Png);
+            try
+            {
+                PortraitSelectNew portraits = new PortraitSelectNew { DeleteButton = new Button { Enabled = false }, Dock = DockStyle.Fill };
+                portraits.DoAddPortrait(null, EventArgs.Empty);
+                List<ImageItem> selected = new List<ImageItem>();
+                portraits.PortraitSelectChanged += (sender, e) => selected.Add((ImageItem)sender);
+                using (Shown shown = new Shown(portraits))
+                {
+                    Bitmap bmp = new Bitmap(240, 320);
+                    portraits.DrawToBitmap(bmp, new Rectangle(0, 0, 240, 320));
+                    Assert.True(HasText(bmp, new Rectangle(40, 40, 200, 40)));
+
+                    portraits.SelectedIndex = 7;
+                    Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
+                    Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Up));
+                    shown.Pump();
+                    Assert.Equal(0, ((ImageItem)portraits.ImageSystem[7]).Bounds.Top);
+
+                    portraits.vscroll.Value = 21;
+                    shown.Pump();
+                    Tap(portraits, new Rectangle(0, 280, 240, 40));
+                    Assert.Equal(21, portraits.SelectedIndex);
+                    Assert.Same(portraits.ImageCustom[0], selected[selected.Count - 1]);
+                    Assert.True(portraits.DeleteButton.Enabled);
+                }
+            }
+            finally
+            {
+                foreach (string file in Directory.GetFiles(own))
+                    File.Delete(file);
             }
         }
 

@@ -25,5 +25,19 @@ namespace TabControls.Tests
             Assert.False(owner.Controls.Contains(c));
             Assert.Equal(1, owner.TabPages.IndexOf(b));
         }
+
+        [Fact]
+        public void APageRemovedBeforeItsFirstPaintPaintsNothing()
+        {
+            TabControlEx.TabControl owner = new TabControlEx.TabControl();
+            using (Shown shown = new Shown(owner))
+            {
+                TabControlEx.TabPage page = new TabControlEx.TabPage();
+                owner.TabPages.Add(page);
+                owner.TabPages.Remove(page);
+                shown.Pump();
+                Assert.Null(page.Parent);
+            }
+        }
     }
 }
