@@ -109,6 +109,14 @@ namespace TabControls.Tests
                 many.TabPages[1].Text = "a much longer caption than the others";
                 many.TabPages.EndUpdate();
                 Assert.True(inner.TabCount < 9);
+
+                one.TabPages.Clear();
+                one.TabPages.BeginUpdate();
+                one.TabPages.Add("A");
+                one.TabPages.Add("B");
+                one.SelectedIndex = 1;
+                one.TabPages.EndUpdate();
+                Assert.Equal("B", one.SelectedTab.Text);
             }
         }
 
@@ -252,17 +260,21 @@ namespace TabControls.Tests
         [Fact]
         public void RemoveAtKeepsOrMovesTheSelection()
         {
+            speed.TabPages.RemoveAt(8);
+            Assert.Equal("P0* P1 P2 P3 P4 P5 P6 P7 P9", View);
             speed.SelectedIndex = 5;
             speed.TabPages.RemoveAt(2);
             Assert.Equal("P5", speed.SelectedTab.Text);
             speed.TabPages.RemoveAt(speed.SelectedIndex);
             Assert.Equal("P4", speed.SelectedTab.Text);
-            Assert.Equal("P0 P1 P3 P4* P6 P7 P8 P9 P10", View);
+            Assert.Equal("P0 P1 P3 P4* P6 P7 P9 P10 P11", View);
 
             speed.TabPages.RemoveAt(0);
             Assert.Equal("P4", speed.SelectedTab.Text);
             speed.SelectedIndex = 0;
             Click("tsbNext");
+            speed.TabPages.RemoveAt(3);
+            Assert.StartsWith("P1* P3 P4 P7 ", View);
             speed.TabPages.RemoveAt(0);
             Assert.Equal("P3", speed.SelectedTab.Text);
 
@@ -278,6 +290,7 @@ namespace TabControls.Tests
             speed.TabPages.BeginUpdate();
             speed.TabPages.RemoveAt(1);
             speed.TabPages.RemoveAt(0);
+            speed.TabPages.RemoveAt(4);
             speed.TabPages.EndUpdate();
             Assert.Equal(3, speed.SelectedIndex);
             Assert.Equal("P5", speed.SelectedTab.Text);

@@ -53,6 +53,18 @@ namespace TabControls.Tests
         }
 
         [Fact]
+        public void ContentTabsAfterASinglePanelTabShowTheirOwnControl()
+        {
+            extend.AddTabPage("a", "tag a");
+            Label b = new Label();
+            extend.AddTabPage(b, "b");
+            extend.MyControl.SelectedIndex = 1;
+            Assert.Same(b, Assert.Single(extend.ContentPanel.Controls.Cast()));
+            extend.MyControl.SelectedIndex = 0;
+            Assert.Empty(extend.ContentPanel.Controls);
+        }
+
+        [Fact]
         public void ContentAddedBeforeTheFormIsShownShowsTheFirstTab()
         {
             TabControlExtend early = new TabControlExtend();
@@ -131,7 +143,7 @@ namespace TabControls.Tests
             events.Clear();
             extend.SetSelectedIndex(1);
             extend.SetSelectedIndex(1);
-            Assert.Equal(new[] { "changed 1 tag b", "changed 1 tag b", "changed 1 tag b" }, events);
+            Assert.Equal(new[] { "changed 1 tag b", "changed 1 tag b" }, events);
         }
 
         [Fact]

@@ -144,9 +144,13 @@ namespace CaltaFen.Library.UIClient
 
         public void EndUpdate()
         {
-            // The queued text and page refresh runs on every EndUpdate call, not only when the
-            // count returns to zero.
+            // The queued text and page refresh runs when the outermost EndUpdate brings the count
+            // back to zero.
             _updateCount--;
+            if (_updateCount > 0)
+            {
+                return;
+            }
             if (_txtChanged)
             {
                 // Text is refreshed before the page layout, so the widths measured afterwards use
@@ -290,10 +294,17 @@ namespace CaltaFen.Library.UIClient
                 }
             }
             bool hasSelect = !(viewIdx == -1);
+            if (_pageIdxListV.Count == 0)
+            {
+                // Pages added inside an update are not laid out yet, so the view is built around
+                // the target now.
+                this.RebuildPages(pageIdx, false);
+                return;
+            }
             if (!hasSelect)
             {
                 // Reached only when viewIdx is -1. The right-hand comparison holds only when Count
-                // minus hidden count equals 0, for example an empty view table.
+                // minus hidden count equals 0.
                 if (_firstIdxV != _pageIdxListV[_pageIdxListV.Count - 1] && viewIdx == _pageIdxListV.Count - _hideCountR - 1)
                 {
                     this.MoveByStep(1);
@@ -490,6 +501,8 @@ namespace CaltaFen.Library.UIClient
             }
             _pageIdxListV.Clear();
             _pageIdxListVDic.Clear();
+            // The view is built anew from the current pages, so no queued change is left to replay.
+            _pageChangeActionList.Clear();
             // The flag tells the parent control to ignore the selection events raised while the
             // tab set is rebuilt.
             bool quiet = _parent._interlChange;
@@ -789,9 +802,10 @@ namespace CaltaFen.Library.UIClient
                 curTabLeftPageIdx = _pageIdxListV[_firstIdxV];
             }
 
-            // The queue is replayed newest first against the indices saved before the batch.
-            // Example: selected page 3, queued delete 1 then delete 0: replay gives 3→2→1.
-            for (int i = _pageChangeActionList.Count - 1; i >= 0; i--)
+            // The queue is replayed in the order it was made, each action against the indices
+            // left by the one before. Example: selected page 3, queued delete 1 then delete 3:
+            // replay gives 3→2→2.
+            for (int i = 0; i < _pageChangeActionList.Count; i++)
             {
                 PageChangeAction pageChangeInfo = _pageChangeActionList[i];
                 bool subSelectedChange;

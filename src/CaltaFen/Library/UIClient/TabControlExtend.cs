@@ -204,6 +204,10 @@ namespace CaltaFen.Library.UIClient
             // tabPages.
             this.IsSinglePanel = false;
             var p = new TabPage(title);
+            // Single-panel tabs before this one get an empty entry, so the content stays at its
+            // tab's index.
+            while (this.tabPages.Count < this.tabControl1.TabCount)
+                this.tabPages.Add(null);
             // The content goes first: Mono raises SelectedIndexChanged while the first tab is
             // added, and the handler reads the content at the tab's index.
             this.tabPages.Add(item);
@@ -216,6 +220,8 @@ namespace CaltaFen.Library.UIClient
         public void AddTabPage(Control item, TabPage tp)
         {
             this.IsSinglePanel = false;
+            while (this.tabPages.Count < this.tabControl1.TabCount)
+                this.tabPages.Add(null);
             this.tabPages.Add(item);
             this.tabControl1.TabPages.Add(tp);
             if (this.tabControl1.SelectedTab == tp)
@@ -247,8 +253,8 @@ namespace CaltaFen.Library.UIClient
         {
             if (index >= 0 && index < this.tabControl1.TabCount)
             {
-                // Tabs added in single-panel mode have no content entry, so the content list may
-                // be shorter than the tab list.
+                // Single-panel tabs after the last content tab have no content entry, so the
+                // content list may be shorter than the tab list.
                 if (index < this.tabPages.Count)
                     this.tabPages.RemoveAt(index);
                 // The content entry is removed before the tab. If the selection moves during
@@ -266,11 +272,13 @@ namespace CaltaFen.Library.UIClient
         {
             if (index >= 0 && index < this.tabControl1.TabCount)
             {
+                int before = this.tabControl1.SelectedIndex;
                 this.tabControl1.SelectedIndex = index;
-                // Setting the same index again raises no SelectedIndexChanged from TabControl, so
-                // the handler is called directly to refresh content or notify hosts anyway. The
-                // EventArgs passed on is null.
-                this.tabControl1_SelectedIndexChanged(this.tabControl1, null);
+                // Setting the same index again, or any index before the handle exists, raises no
+                // SelectedIndexChanged from TabControl, so the handler is called directly to
+                // refresh content or notify hosts anyway. The EventArgs passed on is null.
+                if (before == index || !this.tabControl1.IsHandleCreated)
+                    this.tabControl1_SelectedIndexChanged(this.tabControl1, null);
             }
         }
 
