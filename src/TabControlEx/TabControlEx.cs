@@ -404,6 +404,9 @@ namespace TabControlEx
         }
         protected override void OnKeyDown(KeyEventArgs e)
         {
+            // Before the portraits are loaded there is nothing to move to or report.
+            if (Count == 0)
+                return;
             switch (e.KeyCode)
             {
                 case Keys.Down:
@@ -416,8 +419,7 @@ namespace TabControlEx
 
             bool bSystem;
             // This runs on every key, including keys other than Up and Down, so listeners hear
-            // PortraitSelectChanged again even when the selection did not move. With both lists
-            // empty, index 0 falls through to ImageCustom and the indexer throws.
+            // PortraitSelectChanged again even when the selection did not move.
             ImageItem contact = GetSelectedItem(SelectedIndex, out bSystem);
             MakeSelectedVisible();
             if (PortraitSelectChanged != null)

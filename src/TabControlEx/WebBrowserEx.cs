@@ -87,6 +87,17 @@ namespace TabControlEx
 
 		private MsgAdapter _msgWnd;
 
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				// The HTML view and the message window are native windows of their own.
+				DestroyWindow(htmlViewHwnd);
+				_msgWnd.Dispose();
+			}
+			base.Dispose(disposing);
+		}
+
 
 		//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
         #region DLL Import
@@ -345,7 +356,7 @@ namespace TabControlEx
 
 		public void SetEnabledScript()
 		{
-			SendMessage(htmlViewHwnd, DTM_ENABLESCRIPTING, 0, 0);
+			SendMessage(htmlViewHwnd, DTM_ENABLESCRIPTING, 0, 1);
 		}
 
 		public void Clear()

@@ -269,6 +269,7 @@ namespace TabControls.Tests
             try
             {
                 PortraitSelectNew portraits = new PortraitSelectNew { DeleteItem = new MenuItem() };
+                Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
                 portraits.DoAddPortrait(null, EventArgs.Empty);
                 Assert.Equal(21, portraits.ImageSystem.Count);
                 Assert.Equal(new[] { "a.gif", "b.png" }, new[] { ((ImageItem)portraits.ImageCustom[0]).Text, ((ImageItem)portraits.ImageCustom[1]).Text });
