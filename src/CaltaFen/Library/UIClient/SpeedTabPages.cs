@@ -122,15 +122,13 @@ namespace CaltaFen.Library.UIClient
         #region 实现IEnumerable<TabPage>接口
         public IEnumerator<TabPage> GetEnumerator()
         {
-            // The cast is needed because List<T>.GetEnumerator returns a struct; the returned
-            // enumerator is boxed.
-            return (IEnumerator<TabPage>)_pageList.GetEnumerator();
+            return _pageList.GetEnumerator();
         }
         #endregion
         #region 实现IEnumerable接口
         IEnumerator IEnumerable.GetEnumerator()
         {
-            return (IEnumerator)_pageList.GetEnumerator();
+            return _pageList.GetEnumerator();
         }
         #endregion
 
@@ -293,7 +291,7 @@ namespace CaltaFen.Library.UIClient
                     return;
                 }
             }
-            bool hasSelect = !(viewIdx == -1);
+            bool hasSelect = viewIdx != -1;
             if (_pageIdxListV.Count == 0)
             {
                 // Pages added inside an update are not laid out yet, so the view is built around
@@ -492,8 +490,8 @@ namespace CaltaFen.Library.UIClient
         /// 实现页签显示区的初始化
         /// </summary>
         /// <param name="selPageIndex"></param>
-        /// <param name="formLeft"></param>
-        internal void RebuildPages(int selPageIndex, bool formLeft)
+        /// <param name="fromLeft"></param>
+        internal void RebuildPages(int selPageIndex, bool fromLeft)
         {
             if (selPageIndex < 0 || _pageList.Count == 0)
             {
@@ -511,7 +509,7 @@ namespace CaltaFen.Library.UIClient
             List<int> tabWidthList = new List<int>();
             try
             {
-                if (formLeft)
+                if (fromLeft)
                 {
                     // Every rebuild starts the view at position 0. Pages left of the target are
                     // inserted at the front, not kept behind a hidden prefix.
@@ -523,9 +521,9 @@ namespace CaltaFen.Library.UIClient
                         _owner.TabPages.Add(_pageList[nextPageIdx]);
                         _pageIdxListV.Add(nextPageIdx);
                         _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
-                        int pageWith = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
-                        tabWidthList.Add(pageWith);
-                        totalWidth += pageWith;
+                        int pageWidth = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
+                        tabWidthList.Add(pageWidth);
+                        totalWidth += pageWidth;
 
                         // The target and the pages after it already fill the width. The finally
                         // block selects the target and recomputes the hidden count.
@@ -538,8 +536,8 @@ namespace CaltaFen.Library.UIClient
                     while (nextPageIdx >= 0)
                     {
                         _owner.TabPages.Insert(0, _pageList[nextPageIdx]);
-                        int pageWith = _owner.GetTabRect(0).Width;
-                        totalWidth += pageWith;
+                        int pageWidth = _owner.GetTabRect(0).Width;
+                        totalWidth += pageWidth;
                         _pageIdxListV.Insert(0, nextPageIdx);
                         _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
                         if (totalWidth > TabWidth)
@@ -582,9 +580,9 @@ namespace CaltaFen.Library.UIClient
                     for (nextPageIdx = selPageIndex; nextPageIdx >= 0; nextPageIdx--)
                     {
                         _owner.TabPages.Insert(0, _pageList[nextPageIdx]);
-                        int pageWith = _owner.GetTabRect(0).Width;
-                        totalWidth += pageWith;
-                        tabWidthList.Insert(0, pageWith);
+                        int pageWidth = _owner.GetTabRect(0).Width;
+                        totalWidth += pageWidth;
+                        tabWidthList.Insert(0, pageWidth);
                         _pageIdxListV.Insert(0, nextPageIdx);
                         _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
                         if (totalWidth > TabWidth)
@@ -604,9 +602,9 @@ namespace CaltaFen.Library.UIClient
                             for (nextPageIdx = selPageIndex + 1; nextPageIdx < _pageList.Count; nextPageIdx++)
                             {
                                 _owner.TabPages.Add(_pageList[nextPageIdx]);
-                                pageWith = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
-                                totalWidth += pageWith;
-                                tabWidthList.Add(pageWith);
+                                pageWidth = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
+                                totalWidth += pageWidth;
+                                tabWidthList.Add(pageWidth);
                                 _pageIdxListV.Add(nextPageIdx);
                                 _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
                                 if (totalWidth > TabWidth)
@@ -620,9 +618,9 @@ namespace CaltaFen.Library.UIClient
                     for (nextPageIdx = selPageIndex + 1; nextPageIdx < _pageList.Count; nextPageIdx++)
                     {
                         _owner.TabPages.Add(_pageList[nextPageIdx]);
-                        int pageWith = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
-                        totalWidth += pageWith;
-                        tabWidthList.Add(pageWith);
+                        int pageWidth = _owner.GetTabRect(_owner.TabPages.Count - 1).Width;
+                        totalWidth += pageWidth;
+                        tabWidthList.Add(pageWidth);
                         _pageIdxListV.Add(nextPageIdx);
                         _pageIdxListVDic.Add(nextPageIdx, nextPageIdx);
                         if (totalWidth > TabWidth)
@@ -673,7 +671,7 @@ namespace CaltaFen.Library.UIClient
                 int tabIdx = _firstIdxV;
                 // Needs a selected tab; the owner's SelectedIndex is assumed not to be -1 here.
                 int selectedIdx = _pageIdxListV[_owner.SelectedIndex];
-                int rightPageIdx = _pageIdxListV[_firstIdxV + 0];
+                int rightPageIdx = _pageIdxListV[_firstIdxV];
                 while (rightPageIdx < _pageList.Count)
                 {
                     if (!_pageIdxListVDic.ContainsKey(rightPageIdx))
@@ -723,9 +721,9 @@ namespace CaltaFen.Library.UIClient
             }
         }
 
-        private int UpdatePageIdx(PageChangeAction pageChangeInfo, int pageIdx, out bool seletectChange)
+        private int UpdatePageIdx(PageChangeAction pageChangeInfo, int pageIdx, out bool selectedChange)
         {
-            seletectChange = false;
+            selectedChange = false;
             if (pageChangeInfo.Del)
             {
                 // When the removed page was this index, the index moves to the page before it, or
@@ -740,7 +738,7 @@ namespace CaltaFen.Library.UIClient
                     {
                         pageIdx = pageChangeInfo.PageIdx - 1;
                     }
-                    seletectChange = true;
+                    selectedChange = true;
                 }
                 else if (pageChangeInfo.PageIdx < pageIdx)
                 {
@@ -1116,7 +1114,7 @@ namespace CaltaFen.Library.UIClient
                 // when viewIdx is already selected.
                 _owner.SelectedIndex = -1;// 强制触发。
             }
-            finally { _parent._interlChange = false; ; }
+            finally { _parent._interlChange = false; }
             // Set outside the suppression, so the parent handles this selection normally.
             _owner.SelectedIndex = viewIdx;
         }
