@@ -12,7 +12,7 @@ namespace CaltaFen.Library.UIClient
         /// These objects are the keys into Events; each event needs its own distinct key.
         /// </summary>
         private static readonly object EventSelectedIndexChanged = new object();
-        private static readonly object EventGruopClicked = new object();
+        private static readonly object EventGroupClicked = new object();
 
 
         private static readonly object BeforeSelectedObj = new object();
@@ -146,13 +146,13 @@ namespace CaltaFen.Library.UIClient
         [Browsable(true)]
         public event EventHandler GroupButtonClicked
         {
-            add { this.Events.AddHandler(EventGruopClicked, value); }
-            remove { this.Events.RemoveHandler(EventGruopClicked, value); }
+            add { this.Events.AddHandler(EventGroupClicked, value); }
+            remove { this.Events.RemoveHandler(EventGroupClicked, value); }
         }
 
         protected virtual void OnGroupButtonClicked(Object sender, EventArgs e)
         {
-            var handler = (EventHandler) this.Events[EventGruopClicked];
+            var handler = (EventHandler) this.Events[EventGroupClicked];
             if (handler != null)
                 handler(sender, e);
         }
@@ -194,8 +194,7 @@ namespace CaltaFen.Library.UIClient
 
         public Rectangle GetTabRect(int index)
         {
-            Rectangle rect = this.tabControl1.GetTabRect(index);
-            return rect;
+            return this.tabControl1.GetTabRect(index);
         }
 
         public void AddTabPage(Control item, string title) //添加不同卡片
