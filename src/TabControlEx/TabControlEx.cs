@@ -131,34 +131,34 @@ namespace TabControlEx
 
             // 画背景图片
             mg.DrawImageStretch(tabBg, cr, false);
-            MyRect topR, topLeft;
+            MyRect portraitCell, textArea;
             // The strip splits into a portrait square on the left and a text area. The text area
             // splits into two rows, each ending in a 16-unit cell on the right: the top row holds
             // device and status icons, the bottom row the new-message icon.
-            cr.SplitH(iTabPageHeight, out topR, out topLeft);
-            MyRect topLeft1, topLeft2;
-            topLeft.SplitV(out topLeft1, out topLeft2);
-            MyRect topLeft11, topLeft222, topLeft111;
-            topLeft1.SplitHRight(ToolsUtility.IsVGAScale(16), out topLeft111, out topLeft11);
-            MyRect topLeft22;
-            topLeft2.SplitHRight(ToolsUtility.IsVGAScale(16), out topLeft22, out topLeft222);
-            if (portraitImage != null) mg.DrawImageStretch(portraitImage, topR.Shrink(1),false);
-            if (deviceImage != null) mg.DrawImage(deviceImage, topLeft11,true);
-            if (statusImage != null) mg.DrawImageAlign(statusImage, topLeft11, AlignH.Right, AlignV.Bottom,true);
+            cr.SplitH(iTabPageHeight, out portraitCell, out textArea);
+            MyRect topRow, bottomRow;
+            textArea.SplitV(out topRow, out bottomRow);
+            MyRect iconCell, newMessageCell, nickNameCell;
+            topRow.SplitHRight(ToolsUtility.IsVGAScale(16), out nickNameCell, out iconCell);
+            MyRect infoTextCell;
+            bottomRow.SplitHRight(ToolsUtility.IsVGAScale(16), out infoTextCell, out newMessageCell);
+            if (portraitImage != null) mg.DrawImageStretch(portraitImage, portraitCell.Shrink(1),false);
+            if (deviceImage != null) mg.DrawImage(deviceImage, iconCell,true);
+            if (statusImage != null) mg.DrawImageAlign(statusImage, iconCell, AlignH.Right, AlignV.Bottom,true);
             mg.SolidBrush.Color = Color.Black;
-            mg.DrawStringSusoension(nickName, topLeft111);
+            mg.DrawStringSusoension(nickName, nickNameCell);
 
             mg.SolidBrush.Color = MyGraphicsDefault.Colors.TreeviewPresenceFore;
             
-            mg.DrawStringSusoension(m_infoText, topLeft22);
+            mg.DrawStringSusoension(m_infoText, infoTextCell);
             if (NewMessageList.Count > 0)
             {
                 // The hint image is reloaded from resources on each paint while messages are
                 // pending, so any value assigned through NewMessageImage is replaced here.
                 newMessageImage = ToolsUtility.GetResourceImage("T_NewMessage");
-                if (newMessageImage != null) mg.DrawImage(newMessageImage, topLeft222, true);
+                if (newMessageImage != null) mg.DrawImage(newMessageImage, newMessageCell, true);
                 // Saved for tap testing in OnMouseDown, as TabControl saves its page's rectangle.
-                NewMessageRect = topLeft222;
+                NewMessageRect = newMessageCell;
             }
         }
 
@@ -611,7 +611,6 @@ namespace TabControlEx
 
         protected virtual void DrawLayout()
         {
-            int imageIndex = 0;
             // Tab buttons are laid out left to right from x = 0, each iTabPageWidth wide. The
             // scroll offset iTabpageStartX is not applied here.
             MyRect r = new MyRect(this.ClientRectangle).TopRect(iTabPageHeight1);
@@ -620,7 +619,6 @@ namespace TabControlEx
             {
                 tabpage.DestRect = showRect;
                 showRect = showRect.MoveRight(iTabPageWidth);
-                imageIndex++;
             }
         }
         protected override void OnResize(EventArgs e)
@@ -672,10 +670,10 @@ namespace TabControlEx
             MyRect con = new MyRect(this.ClientRectangle);
             // The header has two rows: the tab icons, then the status tip row of height
             // iTabPageHeight2 underneath.
-            MyRect middleRect = con.TopRect(iTabPageHeight1 + iTabPageHeight2);
-            MyRect temp = middleRect.TopRect(iTabPageHeight1);
+            MyRect headerRect = con.TopRect(iTabPageHeight1 + iTabPageHeight2);
+            MyRect tabRow = headerRect.TopRect(iTabPageHeight1);
 
-            MyRect rec = middleRect.BottomRect(iTabPageHeight2);
+            MyRect tipRow = headerRect.BottomRect(iTabPageHeight2);
 
 
             Image tabBg = ToolsUtility.GetResourceImage("T_TabBg");
@@ -684,8 +682,8 @@ namespace TabControlEx
             mg.Clear(this.BackColor);
 
 
-            mg.DrawImageStretch(tabBg, temp, false);
-            mg.DrawImageStretch(tabTipBg, rec, false);
+            mg.DrawImageStretch(tabBg, tabRow, false);
+            mg.DrawImageStretch(tabTipBg, tipRow, false);
             for (int i = 0; i < TabPages.Count; i++)
             {
                 TabPage td = TabPages[i];
@@ -693,7 +691,7 @@ namespace TabControlEx
                 if (SelectedIndex == i)
                 {
                     mg.DrawImage(img, td.DestRect, false);
-                    DrawContactStatus2(mg, td, rec);
+                    DrawContactStatus2(mg, td, tipRow);
                 }
                 else
                 {
@@ -709,7 +707,7 @@ namespace TabControlEx
                 }
             }
             mg.Pen.Color = Color.FromArgb(157, 167, 175);
-            mg.DrawLine(temp.BottomEdge);
+            mg.DrawLine(tabRow.BottomEdge);
         }
 
         private void DrawContactStatus2(MyGraphics mg, TabPage tabpage, MyRect mr)
@@ -725,7 +723,7 @@ namespace TabControlEx
             if (tabpage.contact != null)
             {
                 imgDevice = ToolsUtility.GetMySelfDeviceImage(tabpage.contact);
-                imgStatus = (Image)ToolsUtility.getStatusImage(tabpage.contact._statuType, tabpage.contact._friendsType);
+                imgStatus = ToolsUtility.getStatusImage(tabpage.contact._statuType, tabpage.contact._friendsType);
             }
             if (NewMessageList.Count > 0)
             {
@@ -873,8 +871,6 @@ namespace TabControlEx
 
         private Image getTabPageImage(TabPage tp, bool bSelected)
         {
-            Image image;
-
             string tag = string.Empty;
             switch (tp.TabPageType)
             {
@@ -899,17 +895,14 @@ namespace TabControlEx
                 // Page types without an icon get a 1x1 blank bitmap, so drawing never receives
                 // null for them.
                 default:
-                    image = new Bitmap(1, 1);
-                    return image;
+                    return new Bitmap(1, 1);
             }
             // Selected icons use the same resource name with "_Selected" appended, for example
             // "T_Contacts_Selected".
             if (bSelected)
                 tag += "_Selected";
 
-            image = ToolsUtility.GetResourceImage(tag);
-
-            return image;
+            return ToolsUtility.GetResourceImage(tag);
         }
         public event EventHandler TabPageChange;
         public event EventHandler NewMessageClick;

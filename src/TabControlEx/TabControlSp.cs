@@ -46,23 +46,23 @@ namespace TabControlEx
         {
             MyRect mrAll = new MyRect(this.ClientRectangle);
             mrAll = mrAll.TopRect(iTabPageHeight1);
-            MyRect mrProtrait = default(MyRect), mrTabs = default(MyRect);
+            MyRect mrPortrait, mrTabs;
             // A 40-pixel portrait column is split off the left; the rest holds the 18-pixel status
             // band on top and the 19-pixel tab row at the bottom.
-            mrAll.SplitH(40, out mrProtrait, out mrTabs);
-            MyRect mrProtraitInfoBg = mrTabs.TopRect(18);
+            mrAll.SplitH(40, out mrPortrait, out mrTabs);
+            MyRect mrPortraitInfoBg = mrTabs.TopRect(18);
             MyRect mrTabsContent = mrTabs.BottomRect(19);
             MyRect mrTabsLeftArrow = mrTabsContent.LeftRect(16);
             MyRect mrTabsRightArrow = mrTabsContent.RightRect(16);
             MyRect mrTabsAll = mrTabsContent.ShrinkH(16);
-            MyRect mrContactInfoBg = default(MyRect), mrContactStatus = default(MyRect);
+            MyRect mrContactInfoBg, mrContactStatus;
             // The first 20 pixels of the status band take the arc image; the remainder takes the
             // stretched arc background and the status text.
-            mrProtraitInfoBg.SplitH(20, out mrContactInfoBg, out mrContactStatus);
+            mrPortraitInfoBg.SplitH(20, out mrContactInfoBg, out mrContactStatus);
 
             // The background goes first because every later call paints over it.
             mg.DrawImageStretch(m_bmpbg, mrAll, false);
-            DrawProtrait(mg, mrProtrait);
+            DrawPortrait(mg, mrPortrait);
             mg.DrawImageAlign(m_bmpArc, mrContactInfoBg, AlignH.Right, AlignV.Top, false);
             mg.DrawImageStretch(m_bmpArcBg, mrContactStatus, false);
             DrawTabs(mg, mrTabsAll);
@@ -72,7 +72,7 @@ namespace TabControlEx
             mg.DrawImageAlign(m_bmprightarrow, mrTabsRightArrow, AlignH.Center, AlignV.Center, true);
             DrawContactStatus(mg, mrContactStatus);
         }
-        private void DrawProtrait(MyGraphics mg, MyRect mr)
+        private void DrawPortrait(MyGraphics mg, MyRect mr)
         {
             // While unread messages are pending, the portrait slot shows the chat-list icon
             // instead of the selected page's image.
@@ -136,14 +136,14 @@ namespace TabControlEx
                 else//显示状态信息
                 {
                     MyRect mrUserFace = mr.LeftRect(16);
-                    MyRect mrOwerStatusIcon = mr.RightRect(16);
+                    MyRect mrOwnerStatusIcon = mr.RightRect(16);
                     MyRect mrPresence = mr.ShrinkH(16);
 
                     //绘制头像
                     mg.DrawImageStretch(this.IMyContact._userFace, mrUserFace, true);
-                    mg.DrawImageAlign(this.IMyContact.GetOwnerDeviceImage, mrOwerStatusIcon, AlignH.Center, AlignV.Center, true);
+                    mg.DrawImageAlign(this.IMyContact.GetOwnerDeviceImage, mrOwnerStatusIcon, AlignH.Center, AlignV.Center, true);
                     if (this.IMyContact.GetOwnerStatuImage != null)
-                        mg.DrawImageAlign(this.IMyContact.GetOwnerStatuImage, mrOwerStatusIcon, AlignH.Right, AlignV.Bottom, true);
+                        mg.DrawImageAlign(this.IMyContact.GetOwnerStatuImage, mrOwnerStatusIcon, AlignH.Right, AlignV.Bottom, true);
                     mg.SolidBrush.Color = System.Drawing.Color.Black;
                     mrPresence = mrPresence.ShrinkTop(1);
                     // With no presence text only the nickname is drawn; otherwise the nickname is
@@ -163,7 +163,6 @@ namespace TabControlEx
         /// </summary>
         private Bitmap GetTabPageImage(TabPage tp, bool bSmall)
         {
-            Bitmap bmp;
             string skey = "";
             switch (tp.TabPageType)
             {
@@ -183,8 +182,7 @@ namespace TabControlEx
 
             if (bSmall)
                 skey = skey + "_Small";
-            bmp = (Bitmap)ToolsUtility.GetResourceImage(skey);
-            return bmp;
+            return (Bitmap)ToolsUtility.GetResourceImage(skey);
         }
         /// <summary>
         /// Types not listed map to an empty title.

@@ -44,7 +44,7 @@ namespace TabControlEx
             // The 20-pixel arrow columns at each side are removed, and the remaining width is
             // split into two equal tab slots.
             MyRect mrContentAll = mrAll.ShrinkH(20);
-            MyRect mrContentLeft = default(MyRect), mrContentRight = default(MyRect);
+            MyRect mrContentLeft, mrContentRight;
             mrContentAll.SplitH(out mrContentLeft, out mrContentRight);
             mg.DrawImageAlign(m_bmpleftarrow, mrLeftSide, AlignH.Center, AlignV.Center, true);
             mg.DrawImageAlign(m_bmprightarrow, mrRightSide, AlignH.Center, AlignV.Center, true);

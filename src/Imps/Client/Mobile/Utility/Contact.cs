@@ -23,7 +23,7 @@ namespace Imps.Client.Mobile.Utility
 
         public Image GetOwnerStatuImage
         {
-            get { return (Image)ToolsUtility.getStatusImage(_statuType, _friendsType); }
+            get { return ToolsUtility.getStatusImage(_statuType, _friendsType); }
         }
     }
 }

@@ -64,7 +64,7 @@ namespace Imps.Client.Mobile.Utility
         /// The presence icon: one who has not accepted yet shows the waiting icon; a friend online
         /// shows none.
         /// </summary>
-        public static object getStatusImage(int statuType, int friendsType)
+        public static Image getStatusImage(int statuType, int friendsType)
         {
             if (friendsType != 0)
                 return GetResourceImage("T_Status_Waiting");
