@@ -58,7 +58,7 @@ namespace TabControlEx
 		}
 
 		//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
-        private nint HtmlCtrlHwnd = IntPtr.Zero;
+        private IntPtr HtmlCtrlHwnd = IntPtr.Zero;
 		public WebBrowserEx()
 		{
 
@@ -76,7 +76,7 @@ namespace TabControlEx
 			// its parent, the message window.
 			_msgWnd.Child = htmlViewHwnd = CreateWindowEx(0, "DISPLAYCLASS", "", WS_CHILD | WS_VISIBLE, 0, 0, 0, 0, _msgWnd.Hwnd, IntPtr.Zero, 0);
 		}
-		private nint Hwnd
+		private IntPtr Hwnd
 		{
 			get
 			{
@@ -102,42 +102,42 @@ namespace TabControlEx
 		//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
         #region DLL Import
         [DllImport("coredll.dll", EntryPoint = "CreateWindowEx")]
-        public static extern nint CreateWindowEx(uint exStyle, string className, string windowName, uint style, int x, int y, int w, int h, nint hWndParent, nint hInstance, int param);
+        public static extern IntPtr CreateWindowEx(uint exStyle, string className, string windowName, uint style, int x, int y, int w, int h, IntPtr hWndParent, IntPtr hInstance, int param);
         [DllImport("coredll.dll", EntryPoint = "GetCapture")]
-        public static extern nint GetCapture();
+        public static extern IntPtr GetCapture();
         [DllImport("coredll.dll", EntryPoint = "DestroyWindow")]
-        public static extern bool DestroyWindow(nint hwnd);
+        public static extern bool DestroyWindow(IntPtr hwnd);
         [DllImport("coredll.dll", EntryPoint = "SetWindowPos")]
-        public static extern bool SetWindowPos(nint hWnd, nint hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
+        public static extern bool SetWindowPos(IntPtr hWnd, IntPtr hWndInsertAfter, int X, int Y, int cx, int cy, uint uFlags);
         [DllImport("coredll.dll", EntryPoint = "MoveWindow")]
-        public static extern bool MoveWindow(nint hWnd, int X, int Y, int nWidth, int nHeight, bool bRepaint);
+        public static extern bool MoveWindow(IntPtr hWnd, int X, int Y, int nWidth, int nHeight, bool bRepaint);
         [DllImport("coredll.dll", EntryPoint = "SendMessage")]
-        private static extern int SendMessage(nint hWnd, uint Msg, uint wParam, uint lParam);
+        private static extern int SendMessage(IntPtr hWnd, uint Msg, uint wParam, uint lParam);
         [DllImport("coredll.dll", EntryPoint = "SendMessage")]
-        private static extern int SendMessage(nint hWnd, uint Msg, uint wParam, string lParam);
+        private static extern int SendMessage(IntPtr hWnd, uint Msg, uint wParam, string lParam);
         [DllImport("coredll.dll", EntryPoint = "GetWindowLong")]
-        private static extern int GetWindowLong(nint hWnd, int nIndex);
+        private static extern int GetWindowLong(IntPtr hWnd, int nIndex);
         [DllImport("coredll.dll", EntryPoint = "SetWindowLong")]
-        private static extern int SetWindowLong(nint hWnd, int nIndex, int dwNewLong);
+        private static extern int SetWindowLong(IntPtr hWnd, int nIndex, int dwNewLong);
         [DllImport("coredll.dll", EntryPoint = "SetParent")]
-        public static extern nint SetParent(nint hWndChild, nint hWndNewParent);
+        public static extern IntPtr SetParent(IntPtr hWndChild, IntPtr hWndNewParent);
         [DllImport("coredll.dll", EntryPoint = "GetWindow", SetLastError = true)]
-        public static extern nint GetWindow(nint hWnd, int nCmd);
+        public static extern IntPtr GetWindow(IntPtr hWnd, int nCmd);
         [DllImport("coredll.dll", EntryPoint = "SetFocus", SetLastError = true)]
-        public static extern bool SetFocus(nint hWnd);
+        public static extern bool SetFocus(IntPtr hWnd);
         #endregion
 
 		//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
 		internal struct NmHdr 
 		{
-			internal nint hwndFrom;
+			internal IntPtr hwndFrom;
 			internal uint idFrom;
 			internal uint code;
 
 			/// <summary>
 			/// Copies the native structure, so later changes at the pointer are not seen.
 			/// </summary>
-			internal static NmHdr GetStruct(nint p)
+			internal static NmHdr GetStruct(IntPtr p)
 			{
 				return (NmHdr)Marshal.PtrToStructure(p, typeof(NmHdr));
 			}
@@ -150,12 +150,12 @@ namespace TabControlEx
 		internal struct HtmlViewMessage 
 		{
 			internal NmHdr hdr;
-			internal nint szTarget;
-			internal nint szData;
+			internal IntPtr szTarget;
+			internal IntPtr szData;
             internal int dwCookieFlags;  //sniffed cookies to be send in header for this request.
-			internal nint szExInfo;
+			internal IntPtr szExInfo;
 
-			internal  static HtmlViewMessage GetStruct(nint p)
+			internal  static HtmlViewMessage GetStruct(IntPtr p)
 			{
 				return (HtmlViewMessage)Marshal.PtrToStructure(p, typeof(HtmlViewMessage));
 			}
@@ -197,8 +197,8 @@ namespace TabControlEx
 			internal NmHdr hdr;
 			internal Point pt;
 			internal uint  uTypeFlags;
-			internal nint szLinkHREF;
-			internal nint szLinkName;
+			internal IntPtr szLinkHREF;
+			internal IntPtr szLinkName;
 			/// <summary>
 			/// The unused fields hold their place so that dwImageCookie and the later fields keep
 			/// their native offsets.
@@ -206,7 +206,7 @@ namespace TabControlEx
 			internal int dwUnused1;
 			internal int dwImageCookie;
 			internal int dwUnused2;
-			internal static HtmlContextMessage GetStruct(nint p)
+			internal static HtmlContextMessage GetStruct(IntPtr p)
 			{
 				return (HtmlContextMessage)Marshal.PtrToStructure(p, typeof(HtmlContextMessage));
 			}
@@ -245,9 +245,9 @@ namespace TabControlEx
             private const int SWP_NOZORDER = 0x0004;
             private const int SWP_SHOWWINDOW = 0x0040;
             private WebBrowserEx _ctrl;
-			private nint _child;
+			private IntPtr _child;
 
-			internal nint Child
+			internal IntPtr Child
 			{
 				set
 				{
@@ -269,7 +269,7 @@ namespace TabControlEx
 				// message window lives inside the control rather than as a top-level window.
 				SetWindowLong(base.Hwnd, GWL_STYLE, (style & (~(WS_CAPTION | WS_POPUP))) | WS_CHILD | WS_VISIBLE);
 				SetParent(Hwnd, ctrl.Hwnd);
-				SetWindowPos(Hwnd, IntPtr.Zero, 0, 0, 0, 0, WM_WINDOWPOSCHANGED);
+				SetWindowPos(Hwnd, IntPtr.Zero, 0, 0, 0, 0, SWP_NOSIZE | SWP_NOMOVE | SWP_NOZORDER | SWP_SHOWWINDOW);
 			}
 			
 			//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
@@ -294,7 +294,7 @@ namespace TabControlEx
 
 		}
 
-		private nint htmlViewHwnd = IntPtr.Zero;
+		private IntPtr htmlViewHwnd = IntPtr.Zero;
 		//  * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * * 
 		protected override void OnResize(EventArgs e)
 		{
@@ -421,7 +421,7 @@ namespace TabControlEx
 			{
 				// Focus goes to the window GetWindow returns for the HTML view, not to the view
 				// handle itself.
-				nint wHWND =  GetWindow(htmlViewHwnd, 5);
+				IntPtr wHWND =  GetWindow(htmlViewHwnd, 5);
 				SetFocus(wHWND);
 			}
 		}
