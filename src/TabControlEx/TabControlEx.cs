@@ -387,17 +387,17 @@ namespace TabControlEx
         {
             // Rows are one ItemHeight tall with no gap, so row n covers n*ItemHeight up to
             // (n+1)*ItemHeight in content coordinates.
-            int i1 = SelectedIndex * ItemHeight;
-            int i2 = (SelectedIndex + 1) * ItemHeight;
-            int j1 = vscroll.Value * ItemHeight;
-            int j2 = j1 + Height;
-            if (i1 >= j1 && i2 <= j2)
+            int rowTop = SelectedIndex * ItemHeight;
+            int rowBottom = (SelectedIndex + 1) * ItemHeight;
+            int viewTop = vscroll.Value * ItemHeight;
+            int viewBottom = viewTop + Height;
+            if (rowTop >= viewTop && rowBottom <= viewBottom)
             {
                 return;
             }
             // The scrollbar only moves when the row lies wholly outside the view; a row that is
             // partly visible leaves the scroll position unchanged.
-            if (i2 <= j1 || i1 >= j2)
+            if (rowBottom <= viewTop || rowTop >= viewBottom)
             {
                 vscroll.Value = SelectedIndex;
             }
@@ -420,10 +420,10 @@ namespace TabControlEx
             bool bSystem;
             // This runs on every key, including keys other than Up and Down, so listeners hear
             // PortraitSelectChanged again even when the selection did not move.
-            ImageItem contact = GetSelectedItem(SelectedIndex, out bSystem);
+            ImageItem item = GetSelectedItem(SelectedIndex, out bSystem);
             MakeSelectedVisible();
             if (PortraitSelectChanged != null)
-                PortraitSelectChanged(contact, null);
+                PortraitSelectChanged(item, null);
 
             // Built-in portraits cannot be deleted, so delete stays enabled only for custom items.
             // DeleteItem is used whenever DeleteButton is null, so one of the two must be set.
