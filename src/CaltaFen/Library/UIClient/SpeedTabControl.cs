@@ -11,7 +11,7 @@ namespace CaltaFen.Library.UIClient
         /// Repeat state: 1 or -1 means next or previous is held over its button, 2 or -2 means held
         /// but the pointer has left, and 0 means idle.
         /// </summary>
-        int _isHover;
+        int _repeatState;
         bool _timerStart;
         TabControlEventArgs _selectedArgs;
 
@@ -251,60 +251,60 @@ namespace CaltaFen.Library.UIClient
         void tsbNext_MouseEnter(object sender, EventArgs e)
         {
             // A button released outside the control leaves a stale state, so it is cleared here.
-            if ((_isHover > 0 && !tsbNext.Pressed) || (_isHover < 0 && !tsbPre.Pressed))
+            if ((_repeatState > 0 && !tsbNext.Pressed) || (_repeatState < 0 && !tsbPre.Pressed))
             {
-                _isHover = 0;
+                _repeatState = 0;
             }
             // Pointer back over the held button, so repeating resumes.
-            if (_isHover == 2)
+            if (_repeatState == 2)
             {
-                _isHover = 1;
+                _repeatState = 1;
                 return;
             }
-            if (_isHover == -2)
+            if (_repeatState == -2)
             {
-                _isHover = -1;
+                _repeatState = -1;
             }
         }
 
         void tsbNext_MouseUp(object sender, MouseEventArgs e)
         {
             // Either release stops repeating at the next tick.
-            _isHover = 0;
+            _repeatState = 0;
         }
 
         void tsbNext_MouseDown(object sender, MouseEventArgs e)
         {
             if (tsbNext.Pressed && sender == tsbNext)
             {
-                _isHover = 1;
+                _repeatState = 1;
                 timer1.Start();
                 return;
             }
             if (tsbPre.Pressed && sender == tsbPre)
             {
-                _isHover = -1;
+                _repeatState = -1;
                 timer1.Start();
             }
         }
 
         void tsbNext_MouseLeave(object sender, EventArgs e)
         {
-            if (_isHover == 1)
+            if (_repeatState == 1)
             {
                 // Pointer left while held, so repeating pauses but keeps its direction.
-                _isHover = 2;
+                _repeatState = 2;
                 return;
             }
-            if (_isHover == -1)
+            if (_repeatState == -1)
             {
-                _isHover = -2;
+                _repeatState = -2;
             }
         }
 
         void timer1_Tick(object sender, EventArgs e)
         {
-            if (_isHover == 0)
+            if (_repeatState == 0)
             {
                 timer1.Stop();
                 // Cleared so the next press gets the initial delay again.
@@ -319,13 +319,13 @@ namespace CaltaFen.Library.UIClient
                 // ms.
                 System.Threading.Thread.Sleep(500);
             }
-            if (_isHover == 1)
+            if (_repeatState == 1)
             {
                 _tabPages.MoveByStep(1);
                 FixLocation();
                 return;
             }
-            if (_isHover == -1)
+            if (_repeatState == -1)
             {
                 _tabPages.MoveByStep(-1);
                 FixLocation();
