@@ -199,10 +199,14 @@ namespace CaltaFen.Library.UIClient
 
         public void AddTabPage(Control item, string title) //添加不同卡片
         {
+            this.AddTabPage(item, new TabPage(title));
+        }
+
+        public void AddTabPage(Control item, TabPage tp)
+        {
             // Switches the whole control to per-tab content. Every tab must now have an entry in
             // tabPages.
             this.IsSinglePanel = false;
-            var p = new TabPage(title);
             // Single-panel tabs before this one get an empty entry, so the content stays at its
             // tab's index.
             while (this.tabPages.Count < this.tabControl1.TabCount)
@@ -210,19 +214,8 @@ namespace CaltaFen.Library.UIClient
             // The content goes first: Mono raises SelectedIndexChanged while the first tab is
             // added, and the handler reads the content at the tab's index.
             this.tabPages.Add(item);
-            this.tabControl1.TabPages.Add(p);
-            // Mono raises no SelectedIndexChanged for a first tab added before the handle exists.
-            if (this.tabControl1.SelectedTab == p)
-                this.tabControl1_SelectedIndexChanged(this.tabControl1, EventArgs.Empty);
-        }
-
-        public void AddTabPage(Control item, TabPage tp)
-        {
-            this.IsSinglePanel = false;
-            while (this.tabPages.Count < this.tabControl1.TabCount)
-                this.tabPages.Add(null);
-            this.tabPages.Add(item);
             this.tabControl1.TabPages.Add(tp);
+            // Mono raises no SelectedIndexChanged for a first tab added before the handle exists.
             if (this.tabControl1.SelectedTab == tp)
                 this.tabControl1_SelectedIndexChanged(this.tabControl1, EventArgs.Empty);
         }
