@@ -15,13 +15,6 @@ namespace TabControls.Tests
                 shown.Pump();
         }
 
-        static T WithPages<T>(T owner, params TabPageType[] types) where T : TabControlEx.TabControl
-        {
-            foreach (TabPageType type in types)
-                owner.TabPages.Add(new TabControlEx.TabPage { TabPageType = type });
-            return owner;
-        }
-
         [Fact]
         public void SpeedTabControlPaints()
         {
@@ -41,19 +34,19 @@ namespace TabControls.Tests
         [Fact]
         public void TabControlPaints()
         {
-            Paints(WithPages(new TabControlEx.TabControl(), TabPageType.ContactPage, TabPageType.SingleChat));
+            Paints(TabControlExTests.WithPages(new TabControlEx.TabControl(), TabPageType.ContactPage, TabPageType.SingleChat));
         }
 
         [Fact]
         public void TabControlSpPaints()
         {
-            Paints(WithPages(new TabControlSp(), TabPageType.ContactPage, TabPageType.ChattingPage));
+            Paints(TabControlExTests.WithPages(new TabControlSp(), TabPageType.ContactPage, TabPageType.ChattingPage));
         }
 
         [Fact]
         public void TabControlSpInfoPaintsWithTwoPages()
         {
-            Paints(WithPages(new TabControlSpInfo(), TabPageType.PhoneHistory, TabPageType.MessageHistory));
+            Paints(TabControlExTests.WithPages(new TabControlSpInfo(), TabPageType.PhoneHistory, TabPageType.MessageHistory));
         }
 
         [Fact]

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using Xunit;
 
@@ -46,6 +47,12 @@ namespace TabControls.Tests
                 errors.Clear();
                 throw new Exception("raised in the message loop", first);
             }
+        }
+
+        /// <summary>Calls the control's protected On... method, as Windows Forms does for input.</summary>
+        public static void Raise(Control control, string method, EventArgs e)
+        {
+            typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
         }
 
         public void Dispose()

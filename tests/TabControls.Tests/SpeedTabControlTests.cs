@@ -33,9 +33,9 @@ namespace TabControls.Tests
             shown.Dispose();
         }
 
-        T Field<T>(string name)
+        T Field<T>(string name, SpeedTabControl owner = null)
         {
-            return (T)typeof(SpeedTabControl).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(speed);
+            return (T)typeof(SpeedTabControl).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner ?? speed);
         }
 
         TabControl Inner
@@ -55,15 +55,10 @@ namespace TabControls.Tests
             shown.Pump();
         }
 
-        static void Raise(Control control, string method, EventArgs e)
-        {
-            typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
-        }
-
         void Key(Keys key)
         {
             Inner.Focus();
-            Raise(Inner, "OnKeyDown", new KeyEventArgs(key));
+            Shown.Raise(Inner, "OnKeyDown", new KeyEventArgs(key));
             shown.Pump();
         }
 
@@ -86,7 +81,7 @@ namespace TabControls.Tests
                 for (int i = 0; i < 20; i++)
                     other.TabPages.Add("P" + i);
                 other.TabPages.EndUpdate();
-                Assert.Equal(9, ((TabControl)typeof(SpeedTabControl).GetField("tabControl1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(other)).TabCount);
+                Assert.Equal(9, Field<TabControl>("tabControl1", other).TabCount);
                 other.TabPages.AddRange(new[] { new TabPage("P20"), new TabPage("P21") });
                 Assert.Equal(22, other.TabPages.Count);
             }
@@ -103,7 +98,7 @@ namespace TabControls.Tests
                 one.SelectedIndex = 0;
                 Assert.Equal("A", one.SelectedTab.Text);
                 many.TabPages.AddRange(Enumerable.Range(0, 20).Select(i => new TabPage("P" + i)).ToArray());
-                TabControl inner = (TabControl)typeof(SpeedTabControl).GetField("tabControl1", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(many);
+                TabControl inner = Field<TabControl>("tabControl1", many);
                 Assert.Equal(9, inner.TabCount);
                 many.TabPages.BeginUpdate();
                 many.TabPages[1].Text = "a much longer caption than the others";
@@ -139,12 +134,12 @@ namespace TabControls.Tests
             ToolStrip strip = Field<ToolStrip>("toolStrip1");
             System.Drawing.Rectangle r = Field<ToolStripButton>("tsbNext").Bounds;
             MouseEventArgs at = new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0);
-            Raise(strip, "OnMouseMove", at);
-            Raise(strip, "OnMouseDown", at);
+            Shown.Raise(strip, "OnMouseMove", at);
+            Shown.Raise(strip, "OnMouseDown", at);
             DateTime end = DateTime.Now.AddMilliseconds(1300);
             while (DateTime.Now < end)
                 Application.DoEvents();
-            Raise(strip, "OnMouseUp", at);
+            Shown.Raise(strip, "OnMouseUp", at);
             Assert.DoesNotContain("P2 ", View);
         }
 
@@ -195,7 +190,7 @@ namespace TabControls.Tests
         {
             speed.Selecting += (sender, e) => e.Cancel = true;
             System.Drawing.Rectangle r = Inner.GetTabRect(3);
-            Raise(Inner, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
+            Shown.Raise(Inner, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
             shown.Pump();
             AssertSelected(0);
             Key(Keys.Right);
@@ -235,7 +230,7 @@ namespace TabControls.Tests
         {
             Click("tsbNext");
             System.Drawing.Rectangle r = Inner.GetTabRect(3);
-            Raise(Inner, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
+            Shown.Raise(Inner, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
             shown.Pump();
             AssertSelected(3);
             Assert.Equal(new[] { "Selecting 3", "Selected 3", "SelectedIndexChanged 3" }, events);

@@ -15,21 +15,16 @@ namespace TabControls.Tests
     /// <summary>The owner-drawn controls of TabControlEx, each filling a 240 x 320 parent.</summary>
     public class TabControlExTests
     {
-        static T WithPages<T>(T owner, params TabPageType[] types) where T : TabControlEx.TabControl
+        internal static T WithPages<T>(T owner, params TabPageType[] types) where T : TabControlEx.TabControl
         {
             foreach (TabPageType type in types)
                 owner.TabPages.Add(new TabControlEx.TabPage { TabPageType = type, TipText = type.ToString() });
             return owner;
         }
 
-        static void Raise(Control control, string method, EventArgs e)
-        {
-            typeof(Control).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(control, new object[] { e });
-        }
-
         static void Tap(Control control, Rectangle r)
         {
-            Raise(control, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
+            Shown.Raise(control, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width / 2, r.Y + r.Height / 2, 0));
         }
 
         /// <summary>What the control draws into its off-screen bitmap.</summary>
@@ -82,11 +77,11 @@ namespace TabControls.Tests
             TabControlEx.TabControl tabs = WithPages(new TabControlEx.TabControl(), TabPageType.ContactPage, TabPageType.PGGroup, TabPageType.NewsInfo);
             using (Shown shown = new Shown(tabs))
             {
-                Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Left));
+                Shown.Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Left));
                 Assert.Equal(2, tabs.SelectedIndex);
-                Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Right));
+                Shown.Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Right));
                 Assert.Equal(0, tabs.SelectedIndex);
-                Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Right));
+                Shown.Raise(tabs.tbKeyDeal, "OnKeyDown", new KeyEventArgs(Keys.Right));
                 Assert.Equal(1, tabs.SelectedIndex);
             }
         }
@@ -238,8 +233,8 @@ namespace TabControls.Tests
                     Assert.True(HasText(bmp, new Rectangle(40, 40, 200, 40)));
 
                     portraits.SelectedIndex = 7;
-                    Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
-                    Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Up));
+                    Shown.Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
+                    Shown.Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Up));
                     shown.Pump();
                     Assert.Equal(0, ((ImageItem)portraits.ImageSystem[7]).Bounds.Top);
 
@@ -269,7 +264,7 @@ namespace TabControls.Tests
             try
             {
                 PortraitSelectNew portraits = new PortraitSelectNew { DeleteItem = new MenuItem() };
-                Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
+                Shown.Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
                 portraits.DoAddPortrait(null, EventArgs.Empty);
                 Assert.Equal(21, portraits.ImageSystem.Count);
                 Assert.Equal(new[] { "a.gif", "b.png" }, new[] { ((ImageItem)portraits.ImageCustom[0]).Text, ((ImageItem)portraits.ImageCustom[1]).Text });
@@ -277,11 +272,11 @@ namespace TabControls.Tests
                 List<ImageItem> selected = new List<ImageItem>();
                 portraits.PortraitSelectChanged += (sender, e) => selected.Add((ImageItem)sender);
                 portraits.SelectedIndex = 20;
-                Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
+                Shown.Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Down));
                 Assert.Equal(21, portraits.SelectedIndex);
                 Assert.Same(portraits.ImageCustom[0], selected[0]);
                 Assert.True(portraits.DeleteItem.Enabled);
-                Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Up));
+                Shown.Raise(portraits, "OnKeyDown", new KeyEventArgs(Keys.Up));
                 Assert.Same(portraits.ImageSystem[20], selected[1]);
                 Assert.False(portraits.DeleteItem.Enabled);
             }
